@@ -45,7 +45,6 @@ Public Class Form1
             serialPortBVCM.NewLine = vbCr
             serialPortBVCM.RtsEnable = True
             serialPortBVCM.DtrEnable = True
-            serialPortBVCM.ReceivedBytesThreshold = 1
             serialPortBVCM.ReadTimeout = SERIAL_TIMEOUT
             serialPortBVCM.WriteTimeout = SERIAL_TIMEOUT
 
