@@ -159,7 +159,7 @@ Public Class Form1
         CommandShell("Standby")
         If ParseResponse() = False Then
             CommandShell("LineReset")
-            Do While True
+            Do Until Me.IsDisposed
                 CommandShell("Standby")
                 If ParseResponse() = True Then
                     Exit Do
@@ -181,11 +181,16 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Tries up to three times. If all fail, an error is shown and the form is closed.
+    ''' Tries up to three times. If all fail, an error is shown and the form is closed. Once the form
+    ''' is closed, nothing more is sent.
     ''' </summary>
     Private Sub CommandShell(cmnd As String)
         Dim bret As Boolean
         Dim retry As Integer
+
+        If Me.IsDisposed Then
+            Exit Sub
+        End If
 
         CommandBuffer = cmnd
 
@@ -367,7 +372,7 @@ Public Class Form1
 
             ' 項目の切り出し
             Do While True
-                If Mid(ResponseBuffer, sp2, 1) = "," Then
+                If Mid(ResponseBuffer, sp2, 1) = "," Or sp2 > Len(ResponseBuffer) Then
                     Exit Do
                 Else
                     sp2 = sp2 + 1

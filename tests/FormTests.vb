@@ -190,4 +190,17 @@ Public Class FormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CommunicationFailureSaysSoAndCloses()
+        Using unit As New Unit, boxes As New BoxCloser, form As New Form1
+            form.Show()
+            form.Button1.PerformClick()
+            unit.Send("off")
+
+            Assert.True(WaitFor(Function() boxes.Texts.Count > 0, 5))
+            Assert.True(WaitFor(Function() form.IsDisposed, 3))
+            Assert.Equal({"BVCM-MIF-02_Easy: 通信異常"}, boxes.Texts)
+        End Using
+    End Sub
+
 End Class
