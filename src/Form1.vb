@@ -192,9 +192,8 @@ Public Class Form1
             Exit Sub
         End If
 
-        CommandBuffer = cmnd
-
         For retry = 1 To 3
+            CommandBuffer = cmnd
             bret = ExecCommand(CommandBuffer, ResponseBuffer)
             If bret = True Then
                 Exit For

@@ -67,6 +67,15 @@ Public Class FormTests
             End SyncLock
         End Function
 
+        ''' <summary>
+        ''' Each frame that the stand-in got, whole.
+        ''' </summary>
+        Public Function Frames() As List(Of String)
+            SyncLock Lines
+                Return Lines.Where(Function(l) l.StartsWith("<- ")).ToList()
+            End SyncLock
+        End Function
+
         Public Sub Dispose() Implements IDisposable.Dispose
             Proc.Kill()
             Proc.WaitForExit()
@@ -194,7 +203,11 @@ Public Class FormTests
     Public Sub CommunicationFailureSaysSoAndCloses()
         Using unit As New Unit, boxes As New BoxCloser, form As New Form1
             form.Show()
+            ' A frame that the unit did not answer is sent again as it was.
+            unit.Send("drop")
+            Threading.Thread.Sleep(200)
             form.Button1.PerformClick()
+            Assert.Equal({"<- SetAmount,1000,0,15", "<- SetAmount,1000,0,15"}, unit.Frames().Where(Function(f) f.StartsWith("<- SetAmount")))
             unit.Send("off")
 
             Assert.True(WaitFor(Function() boxes.Texts.Count > 0, 5))

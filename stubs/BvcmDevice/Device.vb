@@ -5,6 +5,7 @@
 '   change N         sets the change the unit holds (it starts with 10000)
 '   notready         makes the unit not ready until LineReset
 '   off              makes it stop answering, the port staying open
+'   drop             makes it not answer the next frame, as if that frame were lost on the line
 ' Start: mono BvcmDevice.exe [port]    (port: /dev/ttyUSB0 when none is given)
 Module Device
 
@@ -33,6 +34,7 @@ Module Device
 
     Dim Ready As Boolean = True
     Dim Answering As Boolean = True
+    Dim Dropping As Boolean = False
     Dim State As Integer = 1         ' 01 idle, 02 taking money for a sale, 05 sale ended
     Dim Result As Integer            ' 0, 1 paid, 2 change that could not be paid back
     Dim Price As Integer
@@ -83,6 +85,8 @@ Module Device
             Ready = False
         ElseIf line = "off" Then
             Answering = False
+        ElseIf line = "drop" Then
+            Dropping = True
         End If
     End Sub
 
@@ -140,6 +144,10 @@ Module Device
 
         Console.WriteLine("<- " & frame)
         If Not Answering OrElse frame.Length < 2 Then
+            Return
+        End If
+        If Dropping Then
+            Dropping = False
             Return
         End If
         body = frame.Substring(0, frame.Length - 2)
