@@ -201,6 +201,7 @@ Public Class Form1
         Next
 
         If bret = False Then
+            Me.Timer1.Enabled = False
             MessageBox.Show("BVCM-MIF-02_Easy: 通信異常")
             Me.Close()
         End If

@@ -216,4 +216,18 @@ Public Class FormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CommunicationFailureOnAPickDuringASaleShowsOneBox()
+        Using unit As New Unit, boxes As New BoxCloser, form As New Form1
+            form.Show()
+            form.Button1.PerformClick()
+            unit.Send("off")
+            Threading.Thread.Sleep(200)
+            form.Button2.PerformClick()
+
+            Assert.True(form.IsDisposed)
+            Assert.Equal({"BVCM-MIF-02_Easy: 通信異常"}, boxes.Texts)
+        End Using
+    End Sub
+
 End Class
