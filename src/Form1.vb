@@ -73,9 +73,7 @@ Public Class Form1
 
         PortBVCM = ""
 
-        Dim num As Integer = ListBox1.Items.Count
-
-        For index = 1 To num
+        For index = 1 To ListBox1.Items.Count
             ListBox1.ClearSelected()
             ListBox1.SetSelected(index - 1, True)
             item = ListBox1.SelectedItem
